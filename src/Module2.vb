@@ -1,0 +1,157 @@
+Imports System.IO
+Imports System.Text
+Imports BlueSTATS2._0.NET_GUI.DA
+Imports BlueSTATS2._0.NET_GUI.UI
+Imports BlueSTATS2._0.NET_GUI.Ordbog
+Imports BlueSTATS2._0.NET_GUI.Tools
+Module Module2
+
+    ''' <summary>
+    ''' Returns False if anything throws, including a missing source file; True once every chunk has
+    ''' been written.
+    ''' </summary>
+    Public Function ConvertFile(ByVal sourceFile As String, _
+    ByVal destinationFile As String, _
+    ByVal sourceEncoding As Encoding, _
+    ByVal destinationEncoding As Encoding) As Boolean
+
+        Try
+
+            Dim sr As New FileStream(sourceFile, FileMode.Open)
+            Dim fs As New FileStream(destinationFile, FileMode.Create)
+
+            ' Each chunk of up to 65535 bytes is converted on its own, not together with the rest
+            ' of the file.
+            While sr.Position < sr.Length
+
+                Dim mbytes(65535) As Byte
+                Dim readBytes As Int32 = _
+                sr.Read(mbytes, 0, mbytes.GetUpperBound(0))
+
+                If readBytes < 65535 Then
+                    ReDim Preserve mbytes(readBytes)
+                End If
+
+                Dim convBytes() As Byte = _
+                Encoding.Convert(sourceEncoding, _
+                                    destinationEncoding, _
+                                    mbytes)
+
+                fs.Write(convBytes, 0, convBytes.GetUpperBound(0))
+            End While
+
+            sr.Close()
+            fs.Close()
+
+        Catch ex As Exception
+
+            Return False
+
+        End Try
+
+        Return True
+    End Function
+
+    Function AfterFirst(ByVal sData As String, ByVal sString As String) As String
+        If InStr(1, sData, sString) <> 0 Then
+            ' With "a=b=c" and "=", the length is 5 - 2 - 0 = 3, giving "b=c". Returns "" when the
+            ' marker is absent.
+            Return Right(sData, Len(sData) - InStr(1, sData, sString) - (Len(sString) - 1))
+        Else
+            Return ""
+        End If
+    End Function
+
+    Function BeforeFirst(ByVal sData As String, ByVal sString As String) As String
+        If InStr(1, sData, sString) <> 0 Then
+            Return Left(sData, InStr(1, sData, sString) - 1)
+        Else
+            Return ""
+        End If
+    End Function
+
+    Function AfterLast(ByVal sData As String, ByVal sString As String) As String
+        If InStr(1, sData, sString) <> 0 Then
+            ' With "a=b=c" and "=", the length is 5 - 4 - 0 = 1, giving "c".
+            Return Right(sData, Len(sData) - InStrRev(sData, sString) - (Len(sString) - 1))
+        Else
+            Return ""
+        End If
+    End Function
+
+    Function BeforeLast(ByVal sData As String, ByVal sString As String) As String
+        If InStr(1, sData, sString) <> 0 Then
+            ' With "a=b=c" and "=", this gives "a=b".
+            Return Left(sData, InStrRev(sData, sString) - 1)
+        Else
+            Return ""
+        End If
+    End Function
+
+    Function CountHS(ByVal sdata As String) As Boolean
+
+        ' True if the line holds at least one of these smileys, so a line with several still
+        ' counts once.
+        If InStr(sdata, ":)") > 0 OrElse _
+       InStr(sdata, ":-)") > 0 OrElse _
+       InStr(sdata, ":-]") > 0 OrElse _
+       InStr(sdata, ":]") > 0 OrElse _
+       InStr(sdata, "=]") > 0 OrElse _
+       InStr(sdata, "=)") > 0 OrElse _
+       InStr(sdata, "=D") > 0 OrElse _
+       InStr(sdata, ":-D") > 0 OrElse _
+       InStr(sdata, ":D") > 0 Then
+            Return True
+        Else
+            Return False
+        End If
+
+    End Function
+
+    Function CountSS(ByVal sdata As String) As Boolean
+
+        If InStr(sdata, ":(") > 0 OrElse _
+  InStr(sdata, ":-(") > 0 OrElse _
+  InStr(sdata, ":-[") > 0 OrElse _
+  InStr(sdata, ":[") > 0 OrElse _
+  InStr(sdata, "=[") > 0 OrElse _
+  InStr(sdata, "=(") > 0 OrElse _
+  InStr(sdata, ":'(") > 0 OrElse _
+  InStr(sdata, "='(") > 0 OrElse _
+  InStr(sdata, ":'-(") > 0 Then
+            Return True
+        Else
+            Return False
+        End If
+
+    End Function
+
+    Function PercentOf(ByVal value As Long, ByVal maxvalue As Long) As String
+        Try
+
+            ' With 25 of 200, Delta is 2 and the result is "12.5". A maxvalue of 0 fails the
+            ' division and returns "0".
+            Dim Delta As Decimal = maxvalue / 100
+            Dim Tal As Decimal = value
+            Return Format((Tal / Delta), "####0.##")
+
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
+
+    Function GennemsnitOf(ByVal Ord As Long, ByVal linier As Long) As String
+        Try
+
+            Dim Tal As Decimal = Ord
+            Dim Tal1 As Decimal = linier
+
+            ' With 120 words over 40 lines this gives "3". Zero lines returns "0".
+            Return Format((Tal / Tal1), "####0.##")
+
+        Catch ex As Exception
+            Return 0
+        End Try
+    End Function
+
+End Module
