@@ -18,6 +18,14 @@ Partial Public Class Form1
         Return value.Replace("&", "&amp;").Replace("<", "&lt;").Replace(">", "&gt;").Replace("""", "&quot;")
     End Function
 
+    'Writes a nick as HTML text, linked to its URL when AssUlrs holds one
+    Private Function AssNickUlr(ByVal nick As String) As String
+        If nick <> "" AndAlso AssUlrs.ContainsKey(nick) Then
+            Return "<a href=""" & EncodeHtml(AssUlrs(nick)) & """>" & EncodeHtml(nick) & "</a>"
+        End If
+        Return EncodeHtml(nick)
+    End Function
+
     'Genarate HTML file
     Public Sub GenerateHTML()
 
@@ -120,7 +128,7 @@ Partial Public Class Form1
         Html &= "Statistics generated on " & WeekDay & " " & CStr(Now) & " " & TimeZone & vbCrLf
         ' One is added so both end days count. A report whose StartDay equals EndDay reads as a
         ' 1-day period.
-        Html &= "<br />During this " & DateDiff(DateInterval.Day, StartDay, EndDay) + 1 & "-day reporting period,<br />" & vbCrLf
+        Html &= "<br />During this " & DateDiff(DateInterval.Day, CDate(StartDay), CDate(EndDay)) + 1 & "-day reporting period,<br />" & vbCrLf
         Html &= " a total of <b>" & Nickes.Count & "</b> different nicks were represented on <a href=" & """" & HubAddress & """" & ">" & HubAddress & "</a><br /><br />" & vbCrLf
 
 

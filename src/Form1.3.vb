@@ -94,7 +94,7 @@ Partial Public Class Form1
             End Try
         End If
     End Sub
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Showing the form first keeps it visible behind any load-error message boxes.
         Me.Show()
 
@@ -115,8 +115,8 @@ Partial Public Class Form1
                 Exit For
             Next
             Try
-                FileSystemWatcher1.Path() = BeforeLast(sFileName, "\")
-                FileSystemWatcher1.Filter() = AfterLast(sFileName, "\")
+                FileSystemWatcher1.Path() = Path.GetDirectoryName(sFileName)
+                FileSystemWatcher1.Filter() = Path.GetFileName(sFileName)
             Catch ex As Exception
                 DebugText("FileSystemWatcher error: " & ex.Message)
             End Try
@@ -224,6 +224,9 @@ Partial Public Class Form1
         ' the caller instead of showing a message.
         Dim fs As New System.IO.FileStream(Application.StartupPath & "\" & Name & "\banned.dat", FileMode.Open)
         Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
+        ' Filling the controls below must not save into any set
+        Dim WasLoading As Boolean = Loading
+        Loading = True
         Try
             Banned = formatter.Deserialize(fs)
             fs.Close()
@@ -326,6 +329,7 @@ Partial Public Class Form1
         ' list at the previous set's value.
         CurrentSet = Name
         Label12.Text = "Current ConfigSet: " & CurrentSet
+        Loading = WasLoading
     End Sub
     Public Sub SaveConfigSet(ByVal Name As String)
         Try

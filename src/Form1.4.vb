@@ -4,8 +4,8 @@ Imports System.Runtime.Serialization.Formatters.Binary
 Partial Public Class Form1
     Inherits System.Windows.Forms.Form
 #Region "Dims"
-    Dim Loading As Boolean '!< True when progs are starts and check is changing
-    Dim ConfSets As Hashtable '!< Hashtable holding the configurationsets
+    Dim Loading As Boolean = True '!< True when progs are starts and check is changing
+    Dim ConfSets As New Hashtable '!< Hashtable holding the configurationsets
     Dim FTPserver As String '!< The server of the ftp like: ftp.example.com
     Dim FTPUser As String '!< Username for the ftp
     Dim FTPPass As String '!< Password for the ftp
@@ -83,7 +83,7 @@ Partial Public Class Form1
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
-    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Timer1_Tick(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Timer1.Tick
         ' With LogUpdate off, generation waits for AutoGen, a full GenerationInterval in minutes
         ' since the last run, and no processing already under way. With LogUpdate on, only
         ' OnChange decides.
@@ -504,7 +504,7 @@ Aborted:
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
-    Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub Form1_Resize(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Resize
         ' While minimized, the form is reachable only through the tray icon.
         If Me.WindowState = FormWindowState.Minimized Then
             NotifyIcon1.Visible = True
@@ -519,7 +519,7 @@ Aborted:
     ''' </summary>
     ''' <param name="sender"></param>
     ''' <param name="e"></param>
-    Private Sub NotifyIcon1_Click(ByVal sender As Object, ByVal e As System.EventArgs)
+    Private Sub NotifyIcon1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NotifyIcon1.Click
         ' Restoring fires Resize, which hides the tray icon again.
         Me.WindowState = FormWindowState.Normal
         Me.SetDesktopLocation(10, 10)

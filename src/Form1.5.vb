@@ -7,7 +7,7 @@ Partial Public Class Form1
     ''' <summary>
     ''' Saved to stats_AllWordsBwho.dat, in the same folder as the other tables.
     ''' </summary>
-    Dim AllWordsBwho As Hashtable
+    Dim AllWordsBwho As New Hashtable
 
     ''' <summary>
     ''' Writes each statistics field to its own file under StartupPath\name\data, as

@@ -247,7 +247,7 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub FileSystemWatcher1_Changed(ByVal sender As Object, ByVal e As System.IO.FileSystemEventArgs)
+    Private Sub FileSystemWatcher1_Changed(ByVal sender As Object, ByVal e As System.IO.FileSystemEventArgs) Handles FileSystemWatcher1.Changed
         ' OnChange turns automatic processing on log changes on or off.
         If Not OnChange Then Exit Sub
         ' Processing starts only when exactly one config set is checked; zero or several checked
@@ -291,7 +291,7 @@ Partial Public Class Form1
         End If
     End Sub
 
-    Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button13_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button13.Click
         If FolderBrowserDialog1.ShowDialog = DialogResult.OK Then
             TextBox9.Text = FolderBrowserDialog1.SelectedPath
         End If
@@ -303,13 +303,59 @@ Partial Public Class Form1
         openFileDialog1.DefaultExt = "*.*"
         openFileDialog1.Filter = "Pisg layouts (*.css)|*.css"
         openFileDialog1.ShowDialog()
-        ' Only the text returned by AfterLast is stored, not the full path chosen in the dialog.
+        ' Only the file name is stored, not the full path chosen in the dialog.
         If openFileDialog1.FileName.Length > 0 Then
-            TextBox10.Text = AfterLast(openFileDialog1.FileName, "\")
+            TextBox10.Text = Path.GetFileName(openFileDialog1.FileName)
         End If
     End Sub
 
-    Private Sub Button15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub ListBox1_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ListBox1.SelectedIndexChanged
+        If ListBox1.SelectedIndex >= 0 Then LoadConfigSet(ListBox1.SelectedItem)
+    End Sub
+
+    ' The new check is in CheckedItems only after ItemCheck, so SaveConfig runs after it
+    Private Sub ListBox1_ItemCheck(ByVal sender As Object, ByVal e As ItemCheckEventArgs) Handles ListBox1.ItemCheck
+        If Not Loading Then BeginInvoke(New MethodInvoker(AddressOf SaveConfig))
+    End Sub
+
+    Private Sub Automation_Changed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CheckBox2.CheckedChanged, CheckBox11.CheckedChanged, NumericUpDown1.ValueChanged
+        If Loading Then Exit Sub
+        AutoGen = CheckBox2.Checked
+        OnChange = CheckBox11.Checked
+        GenerationInterval = NumericUpDown1.Value
+        SaveConfig()
+    End Sub
+
+    ' A settings control changed: its value goes to the current set, which is saved at once
+    Private Sub Settings_Changed(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox1.TextChanged, TextBox2.TextChanged, TextBox3.TextChanged, TextBox4.TextChanged, TextBox5.TextChanged, TextBox6.TextChanged, TextBox7.TextChanged, TextBox8.TextChanged, TextBox9.TextChanged, TextBox10.TextChanged, TextBox11.TextChanged, ComboBox1.TextChanged, NumericUpDown2.ValueChanged, _
+        CheckBox1.CheckedChanged, CheckBox3.CheckedChanged, CheckBox4.CheckedChanged, CheckBox5.CheckedChanged, CheckBox6.CheckedChanged, CheckBox7.CheckedChanged, CheckBox8.CheckedChanged, CheckBox10.CheckedChanged, CheckBox12.CheckedChanged
+        If Loading OrElse CurrentSet = Nothing Then Exit Sub
+        FTPserver = TextBox1.Text
+        FTPUser = TextBox2.Text
+        FTPPass = TextBox3.Text
+        FTPpath = TextBox4.Text
+        sFileName = TextBox5.Text
+        HubName = TextBox6.Text
+        HubAddress = TextBox7.Text
+        TimeZone = TextBox8.Text
+        LP_Path = TextBox9.Text
+        Lay_out = TextBox10.Text
+        HTMLfileName = TextBox11.Text
+        sEncoding = ComboBox1.Text
+        TopStats = NumericUpDown2.Value
+        UpFtp = CheckBox1.Checked
+        SaveLocalHTM = CheckBox3.Checked
+        Stats_Active_Times = CheckBox4.Checked
+        Stats_Active_Nick = CheckBox5.Checked
+        Stats_Didnt_MakeTop = CheckBox6.Checked
+        Stats_Big_No = CheckBox7.Checked
+        Stats_Most_Used_Word = CheckBox8.Checked
+        Stats_Most_Ulr = CheckBox10.Checked
+        DownloadLink = CheckBox12.Checked
+        SaveConfigSet(CurrentSet)
+    End Sub
+
+    Private Sub Button15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button15.Click
         Dim CfgSet As String = CurrentSet
         ' VB compares Nothing to a string as an empty string, so an empty CurrentSet is also
         ' treated as no selection.
@@ -335,7 +381,8 @@ Partial Public Class Form1
         End Try
     End Sub
 
-    Private Sub Button17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+    Private Sub Button17_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button17.Click
+        Loading = True
         FTPserver = "localhost:21"
         FTPUser = "username"
         FTPPass = "password"
@@ -346,6 +393,7 @@ Partial Public Class Form1
         TextBox7.Text = "localhost:411"
         If Strings.Left(TextBox7.Text.ToUpper, 8) <> "DCHUB://" Then TextBox7.Text = "dchub://" & TextBox7.Text
         HubAddress = TextBox7.Text
+        Loading = False
         TimeZone = "(GMT+1)"
         sFileName = "c:\"
         sEncoding = "UTF-8 Encoding"

@@ -31,31 +31,49 @@ Partial Public Class Form1
     Dim ProcTrd As Thread
     Dim sFileName As String
     Dim sEncoding As String
+    Dim Lay_out As String
+    Dim HubName As String
+    Dim HubAddress As String
+    Dim TimeZone As String
+    Dim TopStats As Integer
+    Dim LP_Path As String
+    Dim UpFtp As Boolean
+    Dim SaveLocalHTM As Boolean
+    Dim DownloadLink As Boolean
+    Dim Stats_Active_Times As Boolean
+    Dim Stats_Active_Nick As Boolean
+    Dim Stats_Didnt_MakeTop As Boolean
+    Dim Stats_Big_No As Boolean
+    Dim Stats_Most_Used_Word As Boolean
+    Dim Stats_Most_Ulr As Boolean
+    Dim ScanMyUlr As Boolean
+    Dim ScanMyAlias As Boolean
+    Dim AssUlrs As Hashtable '!< Nick to homepage URL, saved as assulr.dat
 
-    Dim ActiveTimes() As Long
+    Dim ActiveTimes(23) As Long
     Dim Aliases As Hashtable
     Dim Banned As Hashtable
-    Dim Nickes As Hashtable
-    Dim lastSeen As Hashtable
-    Dim LastQoute As Hashtable
-    Dim WordCount As Hashtable
-    Dim LineCount As Hashtable
-    Dim CharCount As Hashtable
-    Dim Questions As Hashtable
-    Dim Yells As Hashtable
-    Dim HSm As Hashtable
-    Dim SSm As Hashtable
-    Dim AllWords As Hashtable
-    Dim UlrNick As Hashtable
-    Dim UlrUses As Hashtable
-    Dim OrgUlr As Hashtable
-    Dim Actions As Hashtable
-    Dim ActionsCount As Hashtable
-    Dim InArow As Hashtable
-    Dim Slaps As Hashtable
-    Dim SlapsCount As Hashtable
-    Dim Fetish As Hashtable
-    Dim FetishCount As Hashtable
+    Dim Nickes As New Hashtable
+    Dim lastSeen As New Hashtable
+    Dim LastQoute As New Hashtable
+    Dim WordCount As New Hashtable
+    Dim LineCount As New Hashtable
+    Dim CharCount As New Hashtable
+    Dim Questions As New Hashtable
+    Dim Yells As New Hashtable
+    Dim HSm As New Hashtable
+    Dim SSm As New Hashtable
+    Dim AllWords As New Hashtable
+    Dim UlrNick As New Hashtable
+    Dim UlrUses As New Hashtable
+    Dim OrgUlr As New Hashtable
+    Dim Actions As New Hashtable
+    Dim ActionsCount As New Hashtable
+    Dim InArow As New Hashtable
+    Dim Slaps As New Hashtable
+    Dim SlapsCount As New Hashtable
+    Dim Fetish As New Hashtable
+    Dim FetishCount As New Hashtable
 
     Dim lastNick As String
     Dim lastNickCount As Integer
@@ -63,7 +81,7 @@ Partial Public Class Form1
     Dim EndDay As String
     Dim OldlineCount As Long
 
-    Dim FastGen As Boolean
+    Dim FastGen As Boolean = True
 
     Dim AmProc As Boolean
 
