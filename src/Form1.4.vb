@@ -521,7 +521,8 @@ Aborted:
     ''' <param name="e"></param>
     Private Sub NotifyIcon1_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles NotifyIcon1.Click
         ' Restoring fires Resize, which hides the tray icon again.
-        ' Under Mono the window made again for ShowInTaskbar reads as Normal while it is hidden
+        ' Under Mono the window that ShowInTaskbar makes anew reads as Normal while hidden, so
+        ' Activate shows it.
         Me.Activate()
         Me.WindowState = FormWindowState.Normal
         Me.SetDesktopLocation(10, 10)

@@ -167,23 +167,23 @@ Partial Public Class Form1
         GroupBox5 = New System.Windows.Forms.GroupBox
         Place(GroupBox5, Me, "Forbidden words", 778, 296, 112, 56)
         Button3 = New System.Windows.Forms.Button
-        Place(Button3, GroupBox3, "Ban", 4, 22, 34, 24)
+        Place(Button3, GroupBox3, "Ban", 4, 22, 32, 24)
         Button4 = New System.Windows.Forms.Button
-        Place(Button4, GroupBox3, "Del", 38, 22, 34, 24)
+        Place(Button4, GroupBox3, "Del", 36, 22, 32, 24)
         Button5 = New System.Windows.Forms.Button
-        Place(Button5, GroupBox3, "Show", 72, 22, 36, 24)
+        Place(Button5, GroupBox3, "Show", 68, 22, 40, 24)
         Button6 = New System.Windows.Forms.Button
-        Place(Button6, GroupBox4, "Add", 4, 22, 34, 24)
+        Place(Button6, GroupBox4, "Add", 4, 22, 32, 24)
         Button7 = New System.Windows.Forms.Button
-        Place(Button7, GroupBox4, "Del", 38, 22, 34, 24)
+        Place(Button7, GroupBox4, "Del", 36, 22, 32, 24)
         Button8 = New System.Windows.Forms.Button
-        Place(Button8, GroupBox4, "Show", 72, 22, 36, 24)
+        Place(Button8, GroupBox4, "Show", 68, 22, 40, 24)
         Button9 = New System.Windows.Forms.Button
-        Place(Button9, GroupBox5, "Add", 4, 22, 34, 24)
+        Place(Button9, GroupBox5, "Add", 4, 22, 32, 24)
         Button10 = New System.Windows.Forms.Button
-        Place(Button10, GroupBox5, "Del", 38, 22, 34, 24)
+        Place(Button10, GroupBox5, "Del", 36, 22, 32, 24)
         Button11 = New System.Windows.Forms.Button
-        Place(Button11, GroupBox5, "Show", 72, 22, 36, 24)
+        Place(Button11, GroupBox5, "Show", 68, 22, 40, 24)
 
         LogWindow = New System.Windows.Forms.TextBox
         LogWindow.Multiline = True
