@@ -227,7 +227,7 @@ Partial Public Class Form1
 
                 ' The rank shown starts at 1 while the arrays start at 0, hence the Bytesread - 1
                 ' indexes. The cap keeps the table to at most TopStats rows.
-                maxval = NickesStatTemp.Length - 1
+                maxval = NickesStatTemp.Length
                 If maxval > TopStats Then maxval = TopStats
                 For Bytesread = 1 To maxval
                     NickTotals &= "<tr><td class=""hirankc"">" & Bytesread & "</td>" & vbCrLf
@@ -271,7 +271,7 @@ Partial Public Class Form1
 
                 ' When no nicks exist beyond the ranked rows, the GoTo jumps past the whole
                 ' section and no heading is written.
-                If NickesStatTemp.Length - 1 <= TopStats Then GoTo out
+                If NickesStatTemp.Length <= TopStats Then GoTo out
 
                 Msg = ""
                 Msg = "<br /><b><i>These didn't make it to the top:</i></b><table><tr>" & vbCrLf
@@ -286,7 +286,7 @@ Partial Public Class Form1
                             isGift = True
                             Exit While
                         End If
-                        If iCount2 >= NickesStatTemp.Length - 1 Then
+                        If iCount2 >= NickesStatTemp.Length Then
                             Msg &= "</tr><tr>" & vbCrLf
                             isGift = True
                             Exit While
@@ -353,10 +353,10 @@ out:
 
                 'New highspeed sort
                 Bytesread = 0
-                ' These arrays are one slot larger than Questions.Count. The spare slot keeps
-                ' value 0 and no key, so it sorts among the zero counts.
-                ReDim N(Questions.Count)
-                ReDim Nt(Questions.Count)
+                ' These arrays hold one slot per nick, so no keyless slot can sort among the
+                ' zero counts and reach the LineCount lookups below.
+                ReDim N(Questions.Count - 1)
+                ReDim Nt(Questions.Count - 1)
                 sKeyVal = Questions.GetEnumerator()
                 'Load into the sort arrays
                 While sKeyVal.MoveNext()
@@ -403,8 +403,8 @@ out:
                 'Happy
                 If HSm.Count >= 2 Then
                     Bytesread = 0
-                    ReDim q(HSm.Count)
-                    ReDim t(HSm.Count)
+                    ReDim q(HSm.Count - 1)
+                    ReDim t(HSm.Count - 1)
                     sKeyVal = HSm.GetEnumerator()
                     'Load into the sort arrays
                     While sKeyVal.MoveNext()
@@ -446,8 +446,8 @@ out:
                 'Sad
                 If SSm.Count >= 2 Then
                     Bytesread = 0
-                    ReDim s(SSm.Count)
-                    ReDim st(SSm.Count)
+                    ReDim s(SSm.Count - 1)
+                    ReDim st(SSm.Count - 1)
                     sKeyVal = SSm.GetEnumerator()
                     'Load into the sort arrays
                     While sKeyVal.MoveNext()
