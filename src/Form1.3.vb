@@ -115,8 +115,9 @@ Partial Public Class Form1
                 Exit For
             Next
             Try
-                FileSystemWatcher1.Path() = Path.GetDirectoryName(sFileName)
+                ' Mono takes the filter when the path is set, so the filter goes first.
                 FileSystemWatcher1.Filter() = Path.GetFileName(sFileName)
+                FileSystemWatcher1.Path() = Path.GetDirectoryName(sFileName)
             Catch ex As Exception
                 DebugText("FileSystemWatcher error: " & ex.Message)
             End Try

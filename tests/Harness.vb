@@ -72,6 +72,7 @@ Module Harness
     End Function
 
     Sub Close(ByVal f As Form)
+        G(f, "FileSystemWatcher1").EnableRaisingEvents = False
         f.Close()
         f.Dispose()
         Pump(100)
@@ -148,4 +149,27 @@ Module Harness
             Exit For
         Next
     End Sub
+End Module
+
+Module Data
+    'Nine nicks; HubBot and ali are for the ban and alias tests
+    Public ReadOnly ChatLog As String = Join(New String() {
+        "[2026-12-01 09:05] <alice> hello everybody :)",
+        "[2026-12-01 09:06] <bob> hi alice, see http://example.com/page",
+        "[2026-12-01 09:07] <carol> WHAT IS GOING ON",
+        "[2026-12-01 09:08] <dave> is this the stats channel?",
+        "[2026-12-01 09:09] * alice slaps bob with a large trout",
+        "[2026-12-01 10:10] <erin> morning all :(",
+        "[2026-12-01 10:11] <frank> www.example.org is nice",
+        "[2026-12-01 10:12] <grace> hello hello hello",
+        "[2026-12-01 10:13] * bob touches carol",
+        "[2026-12-01 10:14] <alice> what a darn day",
+        "[2026-12-01 14:15] <bob> http://example.com/page again",
+        "[2026-12-01 14:16] <carol> why?",
+        "[2026-12-01 14:17] <HubBot> automated message",
+        "[2026-12-02 18:18] <ali> i am alice too",
+        "[2026-12-02 18:19] * carol kicks dave",
+        "[2026-12-02 18:20] <dave> ouch :(",
+        "[2026-12-02 22:21] <erin> LOUD NOISES",
+        "[2026-12-02 22:22] * dave touches erin", ""}, vbLf)
 End Module

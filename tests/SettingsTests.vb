@@ -1,0 +1,89 @@
+'Issue: settings reach the config sets (jobs 3, 4, 5, 14, 15)
+Module SettingsTests
+    ReadOnly Boxes() As String = {"TextBox1", "TextBox2", "TextBox3", "TextBox4", "TextBox5", "TextBox6", "TextBox7", "TextBox8", "TextBox9", "TextBox10", "TextBox11"}
+    ReadOnly Checks() As String = {"CheckBox1", "CheckBox3", "CheckBox4", "CheckBox5", "CheckBox6", "CheckBox7", "CheckBox8", "CheckBox10", "CheckBox12"}
+
+    Public Sub EditedSettingsComeBackAfterRestart()
+        Dim f As Form = Open()
+        NewSet(f, "A")
+        NewSet(f, "B")
+        SelectSet(f, "A")
+        For Each b As String In Boxes
+            G(f, b).Text = "v" & b
+        Next
+        For Each cb As String In Checks
+            G(f, cb).Checked = Not G(f, cb).Checked
+        Next
+        G(f, "ComboBox1").Text = "Unicode Encoding"
+        G(f, "NumericUpDown2").Value = 7
+        Dim bFile As String = Path.Combine(Dir, "B", "config.dat")
+        Dim aBytes() As Byte = File.ReadAllBytes(Path.Combine(Dir, "A", "config.dat"))
+        Dim bBytes() As Byte = File.ReadAllBytes(bFile)
+        SelectSet(f, "B")
+        Check(G(f, "TextBox6").Text = "hubname" AndAlso G(f, "Label12").Text = "Current ConfigSet: B", "B shows its own values")
+        SelectSet(f, "A")
+        Check(File.ReadAllBytes(bFile).SequenceEqual(bBytes), "switching leaves B's file as it was")
+        Check(File.ReadAllBytes(Path.Combine(Dir, "A", "config.dat")).SequenceEqual(aBytes), "switching leaves A's file as it was")
+        Close(f)
+        f = Open()
+        SelectSet(f, "A")
+        For Each b As String In Boxes
+            Check(G(f, b).Text = "v" & b, b & " came back")
+        Next
+        For Each cb As String In Checks
+            Check(G(f, cb).Checked = (cb <> "CheckBox12"), cb & " came back")
+        Next
+        Check(G(f, "ComboBox1").Text = "Unicode Encoding" AndAlso G(f, "NumericUpDown2").Value = 7, "encoding and top count came back")
+    End Sub
+
+    Public Sub SetChecksComeBackAfterRestart()
+        Dim f As Form = Open()
+        For Each n As String In New String() {"X", "Y", "Z"}
+            NewSet(f, n)
+        Next
+        Dim list As CheckedListBox = G(f, "ListBox1")
+        list.SetItemChecked(list.Items.IndexOf("X"), True)
+        list.SetItemChecked(list.Items.IndexOf("Z"), True)
+        Pump(200)
+        Close(f)
+        list = G(Open(), "ListBox1")
+        Check(list.CheckedItems.Count = 2 AndAlso list.CheckedItems.Contains("X") AndAlso list.CheckedItems.Contains("Z"), "X and Z checked")
+    End Sub
+
+    Public Sub AutomaticGenerationStartsARun()
+        Dim f As Form = Open()
+        G(f, "CheckBox2").Checked = True
+        G(f, "NumericUpDown1").Value = 1
+        Dim conf As Hashtable = Load("conf.dat")
+        Check(conf("AutoGen") = True AndAlso conf("GenerationInterval") = 1, "saved in conf.dat")
+        Close(f)
+        f = Open()
+        Check(G(f, "CheckBox2").Checked AndAlso G(f, "NumericUpDown1").Value = 1, "back after restart")
+        Pump(1500)
+        WaitRun(f)
+        Check(G(f, "LogWindow").Text.Contains("All Done!"), "the timer started a run")
+    End Sub
+
+    Public Sub LogChangeStartsARun()
+        Dim d As String = TempDir()
+        Dim log As String = Path.Combine(d, "hub.log")
+        File.WriteAllText(log, ChatLog)
+        Dim f As Form = Open()
+        SetUp(f, "W", log, d)
+        G(f, "CheckBox11").Checked = True
+        Close(f)
+        f = Open()
+        Check(G(f, "FileSystemWatcher1").Path = d, "the watcher watches the log's folder")
+        Dim said As New Text.StringBuilder 'the run clears the log window, so its lines are kept here
+        AddHandler CType(G(f, "LogWindow"), TextBox).TextChanged, Sub(o, e) said.Append(o.Text)
+        Pump(1500)
+        File.AppendAllText(log, "[2026-12-03 10:00] <bob> more" & vbLf)
+        Dim t As Date = Now.AddSeconds(10)
+        Do Until said.ToString.Contains("All Done!") OrElse Now > t
+            Pump(100)
+        Loop
+        WaitRun(f)
+        Check(said.ToString.Contains("Changes to log file!"), "the change was seen")
+        Check(File.Exists(Path.Combine(d, "stats.html")), "and a run followed")
+    End Sub
+End Module
