@@ -169,7 +169,20 @@ Module Data
         "[2026-12-01 14:17] <HubBot> automated message",
         "[2026-12-02 18:18] <ali> i am alice too",
         "[2026-12-02 18:19] * carol kicks dave",
-        "[2026-12-02 18:20] <dave> ouch :(",
+        "[2026-12-02 18:20] <dave> ouch darn :(",
         "[2026-12-02 22:21] <erin> LOUD NOISES",
         "[2026-12-02 22:22] * dave touches erin", ""}, vbLf)
+End Module
+
+Module Sets
+    'A form with set W checked, reading text from a log in a new folder and publishing to pub
+    Function Ready(ByVal text As String, ByRef pub As String) As Form
+        Dim d As String = TempDir()
+        pub = Path.Combine(d, "pub")
+        Directory.CreateDirectory(pub)
+        File.WriteAllText(Path.Combine(d, "hub.log"), text)
+        Dim f As Form = Open()
+        SetUp(f, "W", Path.Combine(d, "hub.log"), pub)
+        Return f
+    End Function
 End Module
