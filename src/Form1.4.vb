@@ -351,6 +351,12 @@ Aborted:
     Sub DebugText(ByVal sData As String)
         ' Errors writing to the log window are ignored, so logging can never interrupt the caller.
         On Error Resume Next
+        ' Under Mono, scrolling the log window from the generation thread can hang for good, so
+        ' the line is written on the window's own thread.
+        If LogWindow.InvokeRequired Then
+            LogWindow.Invoke(New Action(Of String)(AddressOf DebugText), sData)
+            Exit Sub
+        End If
         LogWindow.Text = LogWindow.Text & sData + Chr(13) + Chr(10)
         ' Moves the caret to the end so the newest line stays in view.
         LogWindow.Select(Len(LogWindow.Text), 1)

@@ -62,6 +62,7 @@ Namespace Global.AxInetCtlsObjects
                 If resp IsNot Nothing Then
                     ResponseCode = resp.StatusCode
                     ResponseInfo = resp.StatusDescription
+                    resp.Close()
                 Else
                     ResponseCode = -1
                     ResponseInfo = ex.Message
@@ -73,6 +74,8 @@ Namespace Global.AxInetCtlsObjects
         End Sub
 
         Public Sub Cancel()
+            ResponseCode = 0
+            ResponseInfo = ""
         End Sub
 
         Private Function NewRequest(ByVal remotePath As String, ByVal method As String) As FtpWebRequest
