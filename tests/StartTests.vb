@@ -31,13 +31,16 @@ Module StartTests
         Check(G(f, "Label12").Text = "Current ConfigSet: MAINHUB", "listed and selected")
         Check(G(f, "TextBox10").Text = "darkgalaxy.css" AndAlso G(f, "TextBox7").Text = "dchub://localhost:411", "Button17's defaults")
         G(f, "TextBox6").Text = "Main hub"
+        G(f, "TextBox7").Text = "dchub://main:411"
         NewSet(f, "abcdefghijklm")
         Check(Seen.Exists(Function(s) s.Contains("Max length is 12!")), "13 characters refused")
         NewSet(f, "MainHub")
         Check(Seen.Exists(Function(s) s.Contains("The name already exist")), "taken name refused")
         NewSet(f, "other")
+        SelectSet(f, "OTHER")
+        Check(G(f, "TextBox6").Text = "hubname", "a new set gets the defaults")
         SelectSet(f, "MAINHUB")
-        Check(G(f, "TextBox6").Text = "Main hub", "a new set leaves the current set's file alone")
+        Check(G(f, "TextBox6").Text = "Main hub" AndAlso G(f, "TextBox7").Text = "dchub://main:411", "and leaves the current set's file alone")
     End Sub
 
     Public Sub MinimizeGoesToTrayAndIconRestores()
