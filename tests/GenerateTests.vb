@@ -12,7 +12,7 @@ Module GenerateTests
         Check(p.Contains("Total number of lines: 14"), "14 lines counted")
         Check(p.Contains(">28.57%<"), "hour 9 holds 4 of 14 lines")
         Check(p.Contains(">3</td>") AndAlso Not p.Contains(">4</td><td class=""hicell"">"), "three top nicks")
-        Check(p.Contains("grace (1)") AndAlso p.Contains("HubBot (1)"), "runners-up")
+        Check(Split(p, "class=""rankc10""").Length = 7 AndAlso p.Contains("grace (1)"), "the six runners-up")
         Check(p.Contains("50.0% lines contained a question!") AndAlso p.Contains("attacked others <b>1</b> times"), "big numbers")
         Check(p.Contains("<td class=""hicell"">Hello</td>" & vbCrLf & "<td class=""hicell"">4</td>"), "most used word")
         Check(p.Contains("http://example.com/page</a></td><td class=""hicell"">2</td>"), "URL count")
@@ -55,6 +55,8 @@ Module GenerateTests
         Run(f)
         Dim p As String = Page(pub)
         Check(Not p.Contains("HubBot") AndAlso p.Contains("Total number of lines: 13"), "banned by wildcard")
+        Dim top As String = p.Substring(p.IndexOf("Most active nicks"))
+        Check(Split(top.Substring(0, top.IndexOf("</table>")), "hirankc").Length = 8, "all seven nicks in the top table")
         Check(p.Contains("<td class=""hicell"">alice</td>" & vbCrLf & "    <td class=""hicell"">3</td>") AndAlso Not p.Contains(">ali<"), "alias counts under alice")
         Check(p.Contains("""ouch *CENSORED* :(""") AndAlso Not p.ToUpper.Contains(">DARN<"), "forbidden word censored")
         For Each todo As String() In New String()() {New String() {"Button4_Click", "*BOT"}, New String() {"Button7_Click", "ali"}, New String() {"Button10_Click", "darn"}}

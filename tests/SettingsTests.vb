@@ -85,7 +85,8 @@ Module SettingsTests
         WaitRun(f)
         Check(said.ToString.Contains("Changes to log file!"), "the change was seen")
         Check(File.Exists(Path.Combine(d, "stats.html")), "and a run followed")
-        Pump(2000)
-        Check(Split(said.ToString, "Changes to log file!").Length = 2, "the page written beside the log starts no run")
+        Dim written As Date = File.GetLastWriteTime(Path.Combine(d, "stats.html"))
+        Pump(3000)
+        Check(File.GetLastWriteTime(Path.Combine(d, "stats.html")) = written, "the page written beside the log starts no run")
     End Sub
 End Module
