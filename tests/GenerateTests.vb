@@ -56,7 +56,7 @@ Module GenerateTests
         Dim p As String = Page(pub)
         Check(Not p.Contains("HubBot") AndAlso p.Contains("Total number of lines: 13"), "banned by wildcard")
         Dim top As String = p.Substring(p.IndexOf("Most active nicks"))
-        Check(Split(top.Substring(0, top.IndexOf("</table>")), "hirankc").Length = 8, "all seven nicks in the top table")
+        Check(Split(top.Substring(0, top.IndexOf("</table><br />")), "hirankc").Length = 8, "all seven nicks in the top table")
         Check(p.Contains("<td class=""hicell"">alice</td>" & vbCrLf & "    <td class=""hicell"">3</td>") AndAlso Not p.Contains(">ali<"), "alias counts under alice")
         Check(p.Contains("""ouch *CENSORED* :(""") AndAlso Not p.ToUpper.Contains(">DARN<"), "forbidden word censored")
         For Each todo As String() In New String()() {New String() {"Button4_Click", "*BOT"}, New String() {"Button7_Click", "ali"}, New String() {"Button10_Click", "darn"}}
