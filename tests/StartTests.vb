@@ -50,6 +50,7 @@ Module StartTests
         Check(G(f, "NotifyIcon1").Visible AndAlso Not f.ShowInTaskbar, "in the tray")
         C(f, "NotifyIcon1_Click", f, EventArgs.Empty)
         Pump(300)
-        Check(f.WindowState = FormWindowState.Normal AndAlso f.Visible, "restored")
+        Dim x As Process = Process.Start(New ProcessStartInfo("xwininfo", "-id " & f.Handle.ToInt64) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Check(f.WindowState = FormWindowState.Normal AndAlso x.StandardOutput.ReadToEnd.Contains("IsViewable"), "restored on the screen")
     End Sub
 End Module
