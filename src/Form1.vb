@@ -151,7 +151,7 @@ Partial Public Class Form1
         NotifyIcon1.Text = "Stats in progress!"
         Icon = ActiveIcon
 
-        LogWindow.Clear()
+        LogWindow.Invoke(New MethodInvoker(AddressOf LogWindow.Clear))
 
         If ListBox1.CheckedItems.Count = 0 Then
             DebugText(Date.Now() & " No ConfigSet is checked for generation!")
@@ -447,6 +447,7 @@ Partial Public Class Form1
             HSm = New Hashtable
             SSm = New Hashtable
             AllWords = New Hashtable
+            AllWordsBwho = New Hashtable
             UlrNick = New Hashtable
             UlrUses = New Hashtable
             OrgUlr = New Hashtable

@@ -30,6 +30,7 @@ Module GenerateTests
         Click(f, "Button15_Click")
         Run(f)
         Check(Page(pub).Contains("Total number of lines: 16"), "after cleaning the whole log counts once")
+        Check(Page(pub).Contains("<b>dave</b> spoke a total of 8 words!"), "words counted again after cleaning")
     End Sub
 
     Public Sub CleanTablesNeedsASet()

@@ -12,6 +12,11 @@ Module Program
             If Not t.Name.EndsWith("Tests") Then Continue For
             For Each m As MethodInfo In t.GetMethods(BindingFlags.Public Or BindingFlags.Static)
                 If m.GetParameters().Length > 0 Then Continue For
+                'A test that hangs the program's window is a failure, not the end of the run
+                Dim dog As New Threading.Timer(Sub(o)
+                                                   Console.WriteLine("FAIL " & t.Name & "." & m.Name & ": hung")
+                                                   Process.GetCurrentProcess().Kill()
+                                               End Sub, Nothing, 120000, -1)
                 Try
                     Reset()
                     m.Invoke(Nothing, Nothing)
@@ -21,6 +26,7 @@ Module Program
                     Failed += 1
                     Console.WriteLine("FAIL " & t.Name & "." & m.Name & ": " & If(ex.InnerException, ex).Message)
                 End Try
+                dog.Dispose()
                 For Each f As Form In New ArrayList(Application.OpenForms)
                     Close(f)
                 Next

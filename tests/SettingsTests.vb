@@ -62,6 +62,20 @@ Module SettingsTests
         Pump(1500)
         WaitRun(f)
         Check(G(f, "LogWindow").Text.Contains("All Done!"), "the timer started a run")
+        'At 0 minutes the runs follow each other; each clears a log window that has scrolled
+        G(f, "NumericUpDown1").Value = 0
+        For r As Integer = 1 To 5
+            For i As Integer = 1 To 60
+                C(f, "DebugText", "line " & i)
+            Next
+            For Each running As Boolean In New Boolean() {True, False}
+                Dim t As Date = Now.AddSeconds(10)
+                Do While Now < t AndAlso G(f, "AmProc") <> running
+                    Application.DoEvents() 'no sleep: the program's own loop takes X events at once
+                Loop
+            Next
+            Check(Not G(f, "AmProc") AndAlso Not G(f, "LogWindow").Text.Contains("line 1"), "run " & r & " cleared the window")
+        Next
     End Sub
 
     Public Sub LogChangeStartsARun()
