@@ -37,7 +37,7 @@ Partial Public Class Form1
 
 
         Dim stylesheet As New FileStream(Application.StartupPath & "\layout\" & Lay_out, FileMode.Open)
-        Dim bytestylesheet(stylesheet.Length) As Byte
+        Dim bytestylesheet(stylesheet.Length - 1) As Byte
         Dim Bytesread As Integer = stylesheet.Read(bytestylesheet, 0, stylesheet.Length)
         stylesheet.Close()
 
@@ -115,7 +115,7 @@ Partial Public Class Form1
         Html &= "<style type=""text/css"">" & vbCrLf
         ' The layout file is placed inline in the style element, so the saved page needs no
         ' separate stylesheet.
-        Html &= Encoding.ASCII.GetString(bytestylesheet)
+        Html &= Encoding.Default.GetString(bytestylesheet)
         Html &= "</style></head>" & vbCrLf
         Html &= "<body>" & vbCrLf
         Html &= "<div align=""center"">" & vbCrLf
@@ -326,7 +326,7 @@ out:
             Dim st As String()
             Dim N As Long()
             Dim Nt As String()
-            Dim maxval As Integer
+            Dim maxval As Decimal
             Dim CurKey As String
             Dim CurPercent As Decimal
             Dim OtherKey As String
@@ -373,11 +373,7 @@ out:
                 If Questions.Count >= 2 Then
                     ' If the top count is 0, no nick asked anything and the line is left out.
                     If N(0) > 0 Then
-                        ' CInt rounds the leader's percentage to a whole number (halves go to the
-                        ' even number), so 12.5 becomes 12 and prints as "12.0%". The runner-up's
-                        ' Decimal keeps its fraction, so the comparison below weighs a rounded
-                        ' value against an unrounded one.
-                        maxval = CInt(PercentOf(N(0), LineCount(Nt(0))))
+                        maxval = CDec(PercentOf(N(0), LineCount(Nt(0))))
                         CurKey = Nt(0)
                         CurPercent = PercentOf(N(1), LineCount(Nt(1)))
                         OtherKey = Nt(1)
@@ -417,7 +413,7 @@ out:
                     Array.Reverse(q)
 
                     If q(0) > 0 Then
-                        maxval = CInt(PercentOf(q(0), LineCount(t(0))))
+                        maxval = CDec(PercentOf(q(0), LineCount(t(0))))
                         CurKey = t(0)
                         CurPercent = PercentOf(q(1), LineCount(t(1)))
                         OtherKey = t(1)
@@ -460,7 +456,7 @@ out:
                     Array.Reverse(s)
 
                     If s(0) > 0 Then
-                        maxval = CInt(PercentOf(s(0), LineCount(st(0))))
+                        maxval = CDec(PercentOf(s(0), LineCount(st(0))))
                         CurKey = st(0)
                         CurPercent = PercentOf(s(1), LineCount(st(1)))
                         OtherKey = st(1)
@@ -519,7 +515,7 @@ out:
                     Array.Sort(SortNickBistat, NickesStat)
                     Array.Reverse(NickesStat)
                     Array.Reverse(SortNickBistat)
-                    maxval = CInt(PercentOf(SortNickBistat(0), LineCount(NickesStat(0))))
+                    maxval = CDec(PercentOf(SortNickBistat(0), LineCount(NickesStat(0))))
                     CurKey = NickesStat(0)
                     CurPercent = PercentOf(SortNickBistat(1), LineCount(NickesStat(1)))
                     OtherKey = NickesStat(1)

@@ -221,14 +221,14 @@ Partial Public Class Form1
 
     End Sub
     Public Sub LoadConfigSet(ByVal Name As String)
-        ' The stream is opened outside the Try, so a missing set folder or banned.dat raises to
-        ' the caller instead of showing a message.
-        Dim fs As New System.IO.FileStream(Application.StartupPath & "\" & Name & "\banned.dat", FileMode.Open)
+        ' A missing set folder or banned.dat is reported like the other files, and loading goes on.
+        Dim fs As System.IO.FileStream
         Dim formatter As New System.Runtime.Serialization.Formatters.Binary.BinaryFormatter()
         ' Filling the controls below must not save into any set
         Dim WasLoading As Boolean = Loading
         Loading = True
         Try
+            fs = New System.IO.FileStream(Application.StartupPath & "\" & Name & "\banned.dat", FileMode.Open)
             Banned = formatter.Deserialize(fs)
             fs.Close()
         Catch ex As Exception

@@ -254,9 +254,10 @@ Partial Public Class Form1
         ' sets ignore the event.
         If ListBox1.CheckedItems.Count <> 1 Then Exit Sub
 
-        ' While a run is in progress, no second thread is started; the change is only recorded in
-        ' LogUpdate, so overlapping runs never share the tables.
-        If AmProc Then
+        ' While a run is in progress, or its thread has started but not yet set AmProc, no second
+        ' thread is started; the change is only recorded in LogUpdate, so overlapping runs never
+        ' share the tables.
+        If AmProc OrElse ProcTrd.IsAlive Then
             LogUpdate = True
             Exit Sub
         End If

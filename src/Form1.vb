@@ -418,11 +418,14 @@ Partial Public Class Form1
 
                 FileClose(ivcInFilNum)
             Catch ex As Exception
+                ' The log is closed here too, so the temp copy can be deleted below.
+                FileClose()
                 DebugText("Could not parse log file: " & ex.Message)
                 Errors = True
             End Try
 
-            ' The page is built only when parsing succeeded. The tables and config are saved
+            ' The page is built and the tables are saved only when parsing succeeded, so a failed
+            ' run leaves the saved tables and line position as they were. The config is saved
             ' either way.
             If Not Errors Then
                 GenerateHTML()
@@ -430,7 +433,7 @@ Partial Public Class Form1
 
 
             DebugText(Date.Now() & " Saveing tables and cleaning up!")
-            SaveTables(CurrentSet)
+            If Not Errors Then SaveTables(CurrentSet)
 
             SaveConfigSet(CurrentSet)
             ' All statistics are reset after each set so the next checked set starts empty.

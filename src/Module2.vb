@@ -20,8 +20,9 @@ Module Module2
             Dim sr As New FileStream(sourceFile, FileMode.Open)
             Dim fs As New FileStream(destinationFile, FileMode.Create)
 
-            ' Each chunk of up to 65535 bytes is converted on its own, not together with the rest
-            ' of the file.
+            ' The file is read in chunks of up to 65535 bytes. The decoder keeps the bytes of a
+            ' character cut at a chunk border for the next chunk.
+            Dim dec As Decoder = sourceEncoding.GetDecoder()
             While sr.Position < sr.Length
 
                 Dim mbytes(65535) As Byte
@@ -32,12 +33,11 @@ Module Module2
                     ReDim Preserve mbytes(readBytes)
                 End If
 
-                Dim convBytes() As Byte = _
-                Encoding.Convert(sourceEncoding, _
-                                    destinationEncoding, _
-                                    mbytes)
+                Dim chars(dec.GetCharCount(mbytes, 0, readBytes) - 1) As Char
+                dec.GetChars(mbytes, 0, readBytes, chars, 0)
+                Dim convBytes() As Byte = destinationEncoding.GetBytes(chars)
 
-                fs.Write(convBytes, 0, convBytes.GetUpperBound(0))
+                fs.Write(convBytes, 0, convBytes.Length)
             End While
 
             sr.Close()

@@ -77,6 +77,26 @@ Module GenerateTests
 
     Public Sub BadLineReportsParseError()
         Dim pub As String = Nothing
-        Check(Run(Ready("[2026-12-01 xx:05] <bob> hi" & vbLf, pub)).Contains("Could not parse log file"), "parse error")
+        Dim f As Form = Ready(ChatLog & "[2026-12-03 xx:05] <bob> hi" & vbLf, pub)
+        Check(Run(f).Contains("Could not parse log file"), "parse error")
+        Dim fds As Process = Process.Start(New ProcessStartInfo("ls", "-l /proc/" & Process.GetCurrentProcess().Id & "/fd") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        Check(Not fds.StandardOutput.ReadToEnd.Contains("temp_log.txt"), "the log's copy is closed")
+        File.WriteAllText(G(f, "TextBox5").Text, ChatLog)
+        Run(f)
+        Check(Page(pub).Contains("Total number of lines: 14"), "the lines before the bad one count once")
+    End Sub
+
+    'The log is converted in chunks of 65535 bytes
+    Public Sub LongUtf8LogKeepsItsLetters()
+        Dim log As String = ChatLog
+        Do While log.Length < 65400
+            log &= "[2026-12-04 10:00] <grace> filler" & vbLf
+        Loop
+        log &= "[2026-12-04 10:01] <erin> "
+        'The é takes bytes 65534 and 65535, the last of the first chunk and the first of the next
+        log &= Space(65531 - log.Length) & "café au lait" & vbLf
+        Dim pub As String = Nothing
+        Run(Ready(log, pub))
+        Check(Page(pub).Contains(" café au lait""</td>"), "the letter on the border")
     End Sub
 End Module

@@ -102,5 +102,16 @@ Module SettingsTests
         Dim written As Date = File.GetLastWriteTime(Path.Combine(d, "stats.html"))
         Pump(3000)
         Check(File.GetLastWriteTime(Path.Combine(d, "stats.html")) = written, "the page written beside the log starts no run")
+        'The watcher can raise several events for one write: the second starts no second run
+        Dim changed As New FileSystemEventArgs(WatcherChangeTypes.Changed, d, "hub.log")
+        For i As Integer = 1 To 3
+            C(f, "FileSystemWatcher1_Changed", G(f, "FileSystemWatcher1"), changed)
+            Dim first As Object = G(f, "ProcTrd")
+            C(f, "FileSystemWatcher1_Changed", G(f, "FileSystemWatcher1"), changed)
+            Check(G(f, "ProcTrd") Is first, "one run for two events, try " & i)
+            WaitRun(f)
+        Next
+        Pump(1500) 'a change seen during a run is taken by the timer
+        WaitRun(f)
     End Sub
 End Module

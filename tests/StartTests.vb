@@ -12,6 +12,11 @@ Module StartTests
         Check(list.Items.Count = 2, "both sets listed")
         Check(list.CheckedItems.Count = 1 AndAlso list.CheckedItems(0) = "ONE", "ONE checked, TWO not")
         Check(G(f, "LogWindow").Text.Contains("Welcome to BlueSTATS!"), "welcome lines")
+        'With OnChange the checked set is loaded at start; ONE has no folder and so no banned.dat
+        Close(f)
+        Save("conf.dat", New Hashtable From {{"OnChange", True}})
+        f = Open()
+        Check(Seen.Exists(Function(s) s.Contains("Could not load banned.dat")) AndAlso G(f, "LogWindow").Text.Contains("Welcome to BlueSTATS!"), "starts without banned.dat")
     End Sub
 
     Public Sub FirstStartSaysWhatIsMissingAndGoesOn()
