@@ -245,25 +245,22 @@ Partial Public Class Form1
                             sNick = BeforeFirst(sNick, " ")
                             DoAction(sNick, sSpokenLine)
                         End If
-                        ' Nothing compares as 0 here. "InStr(...) <> Nothing" means the character
-                        ' was found, "StrComp(...) = Nothing" means the strings are equal, and
-                        ' "Length <> Nothing" means the text is not empty.
-                        If InStr(sTime, "]") <> Nothing AndAlso InStr(sTime, "[") <> Nothing AndAlso InStr(sTime, "-") <> Nothing AndAlso InStr(sTime, ":") <> Nothing Then
+                        If InStr(sTime, "]") <> 0 AndAlso InStr(sTime, "[") <> 0 AndAlso InStr(sTime, "-") <> 0 AndAlso InStr(sTime, ":") <> 0 Then
 
-                            If InStr(sNick, "<") <> Nothing AndAlso InStr(sNick, ">") <> Nothing Then
+                            If InStr(sNick, "<") <> 0 AndAlso InStr(sNick, ">") <> 0 Then
 
                                 If Not IsNickBanned(sNick.ToUpper) Then
-                                    If sSpokenLine.Length <> Nothing Then
+                                    If sSpokenLine.Length <> 0 Then
 
                                         ' Lines whose text starts with "***" are not counted.
-                                        If StrComp(Strings.Left(sSpokenLine, 3), "***") <> Nothing Then
-                                            If StrComp(Strings.Left(sLogLineD, 1), "[") = Nothing Then
+                                        If StrComp(Strings.Left(sSpokenLine, 3), "***") <> 0 Then
+                                            If StrComp(Strings.Left(sLogLineD, 1), "[") = 0 Then
                                                 sTime = Replace(sTime, "[", "")
                                                 sTime = Replace(sTime, "]", "")
 
                                                 ' StartDay keeps the first counted time of the run
                                                 ' and EndDay the last one.
-                                                If StrComp(StartDay, "") = Nothing Then
+                                                If StrComp(StartDay, "") = 0 Then
                                                     StartDay = sTime
                                                 End If
                                                 EndDay = sTime
@@ -274,7 +271,7 @@ Partial Public Class Form1
                                                     sNick = Aliases(sNick)
                                                 End If
 
-                                                If StrComp(sNick, lastNick) = Nothing Then
+                                                If StrComp(sNick, lastNick) = 0 Then
                                                     lastNickCount = lastNickCount + 1
 
                                                     If lastNickCount >= 5 Then
@@ -305,7 +302,7 @@ Partial Public Class Form1
                                                 Dim iCharsA As Integer = sSpokenLine.Length
 
                                                 Dim bIsQuestion As Boolean = False
-                                                If InStr(sSpokenLine, "?") > Nothing Then
+                                                If InStr(sSpokenLine, "?") > 0 Then
                                                     bIsQuestion = True
                                                 End If
 
@@ -315,7 +312,7 @@ Partial Public Class Form1
                                                 ' line without letters, such as "1234", also
                                                 ' qualifies.
                                                 If sSpokenLine.Length > 3 Then
-                                                    If StrComp(UCase(sSpokenLine), sSpokenLine) = Nothing Then
+                                                    If StrComp(UCase(sSpokenLine), sSpokenLine) = 0 Then
                                                         bIsYell = True
                                                     End If
                                                 End If
