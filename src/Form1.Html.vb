@@ -58,11 +58,11 @@ Partial Public Class Form1
         'Var Deklarationer
 
         Dim iCount As Integer
-        Dim iTempCount As Long
+        Dim iDaysAgo As Long
 
         Dim sKeyVal As IDictionaryEnumerator
         Dim Total As Long
-        Dim Ratio As String
+        Dim LastSeenText As String
         Dim Html As String
         Dim WeekDay As String
 
@@ -89,19 +89,19 @@ Partial Public Class Form1
 
         ' DatePart with the default first day of week numbers Sunday as 1 and Saturday as 7.
         Select Case DatePart(DateInterval.WeekDay, Now)
-            Case 1
+            Case vbSunday
                 WeekDay = "Sunday"
-            Case 2
+            Case vbMonday
                 WeekDay = "Monday"
-            Case 3
+            Case vbTuesday
                 WeekDay = "Tuesday"
-            Case 4
+            Case vbWednesday
                 WeekDay = "Wednesday"
-            Case 5
+            Case vbThursday
                 WeekDay = "Thursday"
-            Case 6
+            Case vbFriday
                 WeekDay = "Friday"
-            Case 7
+            Case vbSaturday
                 WeekDay = "Saturday"
         End Select
 
@@ -141,8 +141,6 @@ Partial Public Class Form1
             ' Each section has its own Try, so a failure drops only that section from the page and
             ' the rest is still built.
             Try
-
-                NumTimes = ""
 
                 NumTimes = "   <table width=""830"" cellpadding=""1"" cellspacing=""0"" border=""0"">" & vbCrLf
 
@@ -205,7 +203,6 @@ Partial Public Class Form1
             Dim NickTotals As String
             Dim maxval As Integer
             Try
-                NickTotals = ""
                 NickTotals = "   <table width=""830"" cellpadding=""1"" cellspacing=""0"" border=""0"">" & vbCrLf
                 NickTotals &= "    <tr>" & vbCrLf
                 NickTotals &= "     <td class=""headlinebg"">" & vbCrLf
@@ -237,11 +234,11 @@ Partial Public Class Form1
                     NickTotals &= "    <td class=""hicell"">" & GennemsnitOf(CharCount(NickesStatTemp(Bytesread - 1)), SortNickBistatTemp(Bytesread - 1)) & "</td>" & vbCrLf
                     ' The difference is in calendar days, so any time earlier today gives 0 and
                     ' shows "Today", and yesterday gives 1 and shows "1 day ago".
-                    iTempCount = DateDiff(DateInterval.Day, lastSeen(NickesStatTemp(Bytesread - 1)), Now)
-                    If iTempCount = 0 Then Ratio = "Today"
-                    If iTempCount = 1 Then Ratio = CStr(iTempCount) & " day ago"
-                    If iTempCount > 1 Then Ratio = CStr(iTempCount) & " days ago"
-                    NickTotals &= "    <td class=""hicell"">" & Ratio & "</td>" & vbCrLf
+                    iDaysAgo = DateDiff(DateInterval.Day, lastSeen(NickesStatTemp(Bytesread - 1)), Now)
+                    If iDaysAgo = 0 Then LastSeenText = "Today"
+                    If iDaysAgo = 1 Then LastSeenText = CStr(iDaysAgo) & " day ago"
+                    If iDaysAgo > 1 Then LastSeenText = CStr(iDaysAgo) & " days ago"
+                    NickTotals &= "    <td class=""hicell"">" & LastSeenText & "</td>" & vbCrLf
                     ' Forbidden words are stripped before encoding, so the filter sees the raw
                     ' chat text rather than HTML entities.
                     NickTotals &= "    <td class=""hicell"">""" & EncodeHtml(StripForbiddenWords(CStr(LastQoute(NickesStatTemp(Bytesread - 1))))) & """" & "</td>" & vbCrLf
@@ -262,9 +259,8 @@ Partial Public Class Form1
         ' The runner-up list starts at index TopStats, the nick right after the last ranked row.
         ' It stops before index TopStats * 3. With TopStats = 10 that covers indices 10 to 29, at
         ' most 20 nicks.
-        Dim iCount2 As Integer = TopStats
-        Dim iCount3 As Integer = TopStats + iCount2 * 2
-        Dim iCount4 As Integer = 1
+        Dim iRunnerUp As Integer = TopStats
+        Dim iRunnerUpEnd As Integer = TopStats * 3
         If Stats_Didnt_MakeTop Then
             Dim Msg As String
             Try
@@ -273,28 +269,26 @@ Partial Public Class Form1
                 ' section and no heading is written.
                 If NickesStatTemp.Length <= TopStats Then GoTo out
 
-                Msg = ""
                 Msg = "<br /><b><i>These didn't make it to the top:</i></b><table><tr>" & vbCrLf
-                Dim isGift As Boolean = False
+                Dim isDone As Boolean = False
                 ' The inner loop fills rows of up to five cells. Exit While leaves both loops when
                 ' the cap or the end of the sorted list is reached.
-                While Not isGift
+                While Not isDone
                     Bytesread = 1
                     Do While Bytesread <= 5
-                        If iCount2 >= iCount3 Then
+                        If iRunnerUp >= iRunnerUpEnd Then
                             Msg &= "</tr><tr>" & vbCrLf
-                            isGift = True
+                            isDone = True
                             Exit While
                         End If
-                        If iCount2 >= NickesStatTemp.Length Then
+                        If iRunnerUp >= NickesStatTemp.Length Then
                             Msg &= "</tr><tr>" & vbCrLf
-                            isGift = True
+                            isDone = True
                             Exit While
                         End If
 
-                        Msg &= "<td class=""rankc10"">" & AssNickUlr(NickesStatTemp(iCount2)) & " (" & SortNickBistatTemp(iCount2) & ")</td>" & vbCrLf
-                        iCount2 = iCount2 + 1
-                        iCount4 = iCount4 + 1
+                        Msg &= "<td class=""rankc10"">" & AssNickUlr(NickesStatTemp(iRunnerUp)) & " (" & SortNickBistatTemp(iRunnerUp) & ")</td>" & vbCrLf
+                        iRunnerUp = iRunnerUp + 1
                         Bytesread = Bytesread + 1
                     Loop
                     Msg &= "</tr><tr>" & vbCrLf
@@ -304,7 +298,7 @@ Partial Public Class Form1
                 Msg &= "</table>" & vbCrLf
                 ' This counts nicks beyond the runner-up cap. For example, 45 nicks with TopStats
                 ' = 10 gives 45 - 30 = 15 other nicks.
-                If NickesStatTemp.Length - iCount3 > 0 Then Msg &= "<b>By the way, there were " & NickesStatTemp.Length - iCount3 & " other nicks.</b>" & vbCrLf
+                If NickesStatTemp.Length - iRunnerUpEnd > 0 Then Msg &= "<b>By the way, there were " & NickesStatTemp.Length - iRunnerUpEnd & " other nicks.</b>" & vbCrLf
                 Msg &= "<br />" & vbCrLf
 
 
@@ -331,7 +325,6 @@ out:
             Dim CurPercent As Decimal
             Dim OtherKey As String
             Try
-                RdfPlayers = ""
                 RdfPlayers = "<br />" & vbCrLf
                 RdfPlayers &= "   <table width=""830"" cellpadding=""1"" cellspacing=""0"" border=""0"">" & vbCrLf
                 RdfPlayers &= "    <tr>" & vbCrLf
@@ -660,7 +653,6 @@ out:
                 Array.Reverse(TempSort)
                 Array.Reverse(TempNickes)
 
-                MostUsedWord = ""
                 MostUsedWord = "   <br />"
                 MostUsedWord &= "<table width=""830"" cellpadding=""1"" cellspacing=""0"" border=""0"">" & vbCrLf
                 MostUsedWord &= "    <tr>" & vbCrLf
@@ -729,7 +721,6 @@ out:
                     Array.Reverse(TempNickes)
 
                     'Hash top referenced URLs
-                    MostUsedUrl = ""
                     MostUsedUrl = "   <table width=""830"" cellpadding=""1"" cellspacing=""0"" border=""0"">"
                     MostUsedUrl &= "    <tr>"
                     MostUsedUrl &= "     <td class=""headlinebg"">"
