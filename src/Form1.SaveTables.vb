@@ -22,7 +22,7 @@ Partial Public Class Form1
             ' missing. The name is used as given, so a name that is not a valid folder name fails
             ' here.
             If Not Directory.Exists(Application.StartupPath & "\" & name & "\" & "data") Then
-                Dim di As DirectoryInfo = Directory.CreateDirectory(Application.StartupPath & "\" & name & "\" & "data")
+                Directory.CreateDirectory(Application.StartupPath & "\" & name & "\" & "data")
             End If
         Catch e As Exception
             ' The method carries on after this message. With no data folder, every file below
@@ -34,17 +34,17 @@ Partial Public Class Form1
             ' The scalar fields are bundled into one Hashtable so they share a single file. Their
             ' key strings are the only way to tell the values apart inside stats_vars.dat, so
             ' renaming a key changes what that file holds.
-            Dim tmp_str As New Hashtable
+            Dim StatsVars As New Hashtable
             ' Hashtable accepts Nothing as a value, so an unset lastNick, StartDay or EndDay is
             ' still stored. Add would throw only on a duplicate key, and this table is new on each
             ' call.
-            tmp_str.Add("lastNick", lastNick)
+            StatsVars.Add("lastNick", lastNick)
             ' The count stays boxed as Integer and OldlineCount as Long, and the binary formatter
             ' keeps those types. A reader must unbox each value to the same type.
-            tmp_str.Add("lastNickCount", lastNickCount)
-            tmp_str.Add("StartDay", StartDay)
-            tmp_str.Add("EndDay", EndDay)
-            tmp_str.Add("OldlineCount", OldlineCount)
+            StatsVars.Add("lastNickCount", lastNickCount)
+            StatsVars.Add("StartDay", StartDay)
+            StatsVars.Add("EndDay", EndDay)
+            StatsVars.Add("OldlineCount", OldlineCount)
 
             ' FileMode.CreateNew below throws if the file already exists, so the earlier file has
             ' to be deleted first. This same Exists, Delete and CreateNew pattern repeats in every
@@ -55,7 +55,7 @@ Partial Public Class Form1
             ' BinaryFormatter needs every key and value in the table to be serializable. Any
             ' failure here goes to the Catch, which reports only the file name and drops the
             ' exception details.
-            Formatter.Serialize(Stream, tmp_str)
+            Formatter.Serialize(Stream, StatsVars)
             Stream.Close()
         Catch e As Exception
             ' Only the file name reaches the user. The exception itself is not shown or kept.

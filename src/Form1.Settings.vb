@@ -51,18 +51,18 @@ Partial Public Class Form1
             sData = sData.ToUpper
             sW = sData.Split(" ")
             For i = 0 To sW.Length - 1
-                If Not IsNumeric(sW(i)) AndAlso Not Forbidden.ContainsKey(sW(i).ToUpper) Then
+                If Not IsNumeric(sW(i)) AndAlso Not Forbidden.ContainsKey(sW(i)) Then
                     If Not AllWords.ContainsKey(sW(i)) Then
                         ' Splitting on a single space yields empty strings between double spaces;
                         ' they are skipped here.
                         If sW(i) <> "" AndAlso sW(i) <> " " Then
                             AllWords.Add(sW(i), 1)
-                            AllWordsBwho.Add(sW(i).ToUpper, nick)
+                            AllWordsBwho.Add(sW(i), nick)
                         End If
                     Else
                         AllWords(sW(i)) += 1
                         ' Only the last nick to use a word is kept, not every user.
-                        AllWordsBwho(sW(i).ToUpper) = nick
+                        AllWordsBwho(sW(i)) = nick
                     End If
                 End If
             Next
@@ -116,8 +116,8 @@ Partial Public Class Form1
             Next
             Try
                 ' Mono takes the filter when the path is set, so the filter goes first.
-                FileSystemWatcher1.Filter() = Path.GetFileName(sFileName)
-                FileSystemWatcher1.Path() = Path.GetDirectoryName(sFileName)
+                FileSystemWatcher1.Filter = Path.GetFileName(sFileName)
+                FileSystemWatcher1.Path = Path.GetDirectoryName(sFileName)
             Catch ex As Exception
                 DebugText("FileSystemWatcher error: " & ex.Message)
             End Try
@@ -337,7 +337,7 @@ Partial Public Class Form1
             ' If the folder cannot be created, each file save below fails and reports its own
             ' error.
             If Not System.IO.Directory.Exists(Application.StartupPath & "\" & Name) Then
-                Dim DInfo As System.IO.DirectoryInfo = System.IO.Directory.CreateDirectory(Application.StartupPath & "\" & Name)
+                System.IO.Directory.CreateDirectory(Application.StartupPath & "\" & Name)
             End If
         Catch ex As Exception
             MessageBox.Show("Could not create \" & Name & " directory!", "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)

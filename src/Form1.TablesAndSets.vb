@@ -357,11 +357,10 @@ Partial Public Class Form1
     End Sub
 
     Private Sub Button15_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button15.Click
-        Dim CfgSet As String = CurrentSet
         ' VB compares Nothing to a string as an empty string, so an empty CurrentSet is also
         ' treated as no selection.
-        If CfgSet <> Nothing Then
-            CleanTables(CfgSet)
+        If CurrentSet <> Nothing Then
+            CleanTables(CurrentSet)
         Else
             MessageBox.Show("Select a ConfigSet first", "Error40", MessageBoxButtons.OK, MessageBoxIcon.Error)
         End If

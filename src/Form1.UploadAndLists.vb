@@ -357,7 +357,7 @@ Aborted:
             LogWindow.Invoke(New Action(Of String)(AddressOf DebugText), sData)
             Exit Sub
         End If
-        LogWindow.Text = LogWindow.Text & sData + Chr(13) + Chr(10)
+        LogWindow.Text = LogWindow.Text & sData & vbCrLf
         ' Moves the caret to the end so the newest line stays in view.
         LogWindow.Select(Len(LogWindow.Text), 1)
         LogWindow.ScrollToCaret()
@@ -479,7 +479,7 @@ Aborted:
         If Not Actions.ContainsKey(nick) Then
             Actions.Add(nick, sData)
         Else
-            Actions.Item(nick) = (sData)
+            Actions.Item(nick) = sData
         End If
         If Not ActionsCount.ContainsKey(nick) Then
             ActionsCount.Add(nick, 1)
@@ -497,11 +497,11 @@ Aborted:
         If CurrentSet = Nothing Then Exit Sub
 
         ' Hashtable enumeration order is not defined, so the list is not sorted.
-        Dim sort As IDictionaryEnumerator = Banned.GetEnumerator
+        Dim entry As IDictionaryEnumerator = Banned.GetEnumerator
         LogWindow.Clear()
         DebugText("Ban-list:")
-        While sort.MoveNext
-            DebugText(sort.Key)
+        While entry.MoveNext
+            DebugText(entry.Key)
         End While
 
     End Sub
@@ -586,11 +586,11 @@ Aborted:
     Private Sub Button8_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button8.Click
         If CurrentSet = Nothing Then Exit Sub
 
-        Dim sort As IDictionaryEnumerator = Aliases.GetEnumerator
+        Dim entry As IDictionaryEnumerator = Aliases.GetEnumerator
         LogWindow.Clear()
         DebugText("Alias-list:")
-        While sort.MoveNext
-            DebugText(sort.Key & " is a alias for: " & sort.Value)
+        While entry.MoveNext
+            DebugText(entry.Key & " is a alias for: " & entry.Value)
         End While
 
     End Sub
@@ -624,11 +624,11 @@ Aborted:
     ''' <param name="sData">The word to validate</param>
     ''' <returns>True if the word is forbidden</returns>
     Function CheckForbiddenWord(ByVal sData As String) As Boolean
-        Dim sort As IDictionaryEnumerator = Forbidden.GetEnumerator
-        While sort.MoveNext
+        Dim entry As IDictionaryEnumerator = Forbidden.GetEnumerator
+        While entry.MoveNext
             ' Substring match: any forbidden word inside a URL drops the whole URL from the
             ' statistics. An empty Forbidden table returns False.
-            If (InStr(sData.ToUpper, CType(sort.Key, String).ToUpper) > 0) Then
+            If (InStr(sData.ToUpper, CType(entry.Key, String).ToUpper) > 0) Then
                 Return True
             End If
         End While
@@ -664,12 +664,12 @@ Aborted:
     Private Sub Button11_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button11.Click
         If CurrentSet = Nothing Then Exit Sub
 
-        Dim sort As IDictionaryEnumerator = Forbidden.GetEnumerator
+        Dim entry As IDictionaryEnumerator = Forbidden.GetEnumerator
         LogWindow.Clear()
         Dim templist As String = ""
         DebugText("Forbidden-Word-list:")
-        While sort.MoveNext
-            templist = templist & sort.Key & ", "
+        While entry.MoveNext
+            templist = templist & entry.Key & ", "
         End While
         ' The Count check keeps Substring from getting a negative length when the list is empty.
         ' The last ", " is cut off.
@@ -682,7 +682,7 @@ Aborted:
     ''' <returns>the filtered string</returns>
     Function StripForbiddenWords(ByVal sData As String) As String
         Dim words() As String
-        Dim sort As IDictionaryEnumerator = Forbidden.GetEnumerator
+        Dim entry As IDictionaryEnumerator = Forbidden.GetEnumerator
         Dim i As Integer
         StripForbiddenWords = ""
         words = sData.Split(" ")
@@ -690,10 +690,10 @@ Aborted:
             ' The enumerator is shared across all words, so the Reset below is what lets every
             ' word be checked; without it only the first word would ever be compared against the
             ' list.
-            While sort.MoveNext
+            While entry.MoveNext
                 ' This is a whole-word match, unlike CheckForbiddenWord, which matches substrings.
                 ' A word with punctuation attached, such as "word," does not match "WORD".
-                If words(i).ToUpper = (CType(sort.Key, String).ToUpper) Then
+                If words(i).ToUpper = (CType(entry.Key, String).ToUpper) Then
                     words(i) = "*CENSORED*"
                 End If
             End While
@@ -702,7 +702,7 @@ Aborted:
             If words(i).Length > 40 Then
                 words(i) = "*Word was to long*"
             End If
-            sort.Reset()
+            entry.Reset()
         Next
         For i = 0 To words.Length - 1
             StripForbiddenWords = StripForbiddenWords + words(i) & " "

@@ -320,9 +320,6 @@ Partial Public Class Form1
                                                 Dim bIsHSm As Boolean
                                                 Dim bIsSSm As Boolean
 
-                                                bIsHSm = False
-                                                bIsSSm = False
-
                                                 bIsHSm = CountHS(sSpokenLine)
                                                 bIsSSm = CountSS(sSpokenLine)
 

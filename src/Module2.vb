@@ -1,9 +1,5 @@
 Imports System.IO
 Imports System.Text
-Imports BlueSTATS2._0.NET_GUI.DA
-Imports BlueSTATS2._0.NET_GUI.UI
-Imports BlueSTATS2._0.NET_GUI.Ordbog
-Imports BlueSTATS2._0.NET_GUI.Tools
 Module Module2
 
     ''' <summary>
