@@ -1,4 +1,4 @@
-'Issue: upload by FTP (job 13), against a local pyftpdlib server
+'Upload by FTP, against a local pyftpdlib server
 Module FtpTests
     Public Sub UploadPutsPageAndImagesAndStopsOnErrors()
         Dim root As String = TempDir()

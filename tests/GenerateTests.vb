@@ -1,4 +1,4 @@
-'Issue: generate the page from a log (jobs 6 to 12)
+'Generating the page from a log: runs, saved tables, lists and the local folder
 Module GenerateTests
     Public Sub GenerateBuildsAndPublishesPage()
         Dim pub As String = Nothing

@@ -1,4 +1,4 @@
-'The rules the jobs rest on
+'The rules that counting and the page rest on
 Module RuleTests
     Public Sub BanWildcards()
         Dim f As Form = Open()

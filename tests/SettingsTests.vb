@@ -1,4 +1,4 @@
-'Issue: settings reach the config sets (jobs 3, 4, 5, 14, 15)
+'Settings reach the config sets and the automation
 Module SettingsTests
     ReadOnly Boxes() As String = {"TextBox1", "TextBox2", "TextBox3", "TextBox4", "TextBox5", "TextBox6", "TextBox7", "TextBox8", "TextBox9", "TextBox10", "TextBox11"}
     ReadOnly Checks() As String = {"CheckBox1", "CheckBox3", "CheckBox4", "CheckBox5", "CheckBox6", "CheckBox7", "CheckBox8", "CheckBox10", "CheckBox12"}

@@ -1,6 +1,6 @@
 Imports BlueSTATS2._0.NET_GUI
 
-'Issue: build and start (jobs 1, 2, 16)
+'Start, new sets and the tray
 Module StartTests
     Public Sub FormStartsAndFillsSetList()
         Dim sets As New Hashtable
