@@ -58,8 +58,9 @@ Namespace Global.AxInetCtlsObjects
                         CurrentDir = "/"
                 End Select
             Catch ex As WebException
+                ' Under Mono a failed connection carries a response with code 0: no reply was had.
                 Dim resp As FtpWebResponse = TryCast(ex.Response, FtpWebResponse)
-                If resp IsNot Nothing Then
+                If resp IsNot Nothing AndAlso resp.StatusCode <> FtpStatusCode.Undefined Then
                     ResponseCode = resp.StatusCode
                     ResponseInfo = resp.StatusDescription
                     resp.Close()

@@ -28,6 +28,9 @@ Module FtpTests
             G(f, "TextBox4").Text = "/stats"
             G(f, "TextBox3").Text = "wrong"
             Check(Run(f).Contains("530"), "the server's refusal is shown")
+            G(f, "TextBox1").Text = "127.0.0.1:" & (port + 1)
+            Dim log As String = Run(f)
+            Check(log.Contains("Aborting FTP upload: Unable to connect") AndAlso Not log.Contains("226"), "a server that can't be reached aborts")
         Finally
             server.Kill()
         End Try
